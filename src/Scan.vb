@@ -287,9 +287,13 @@ Public Class Scan
 
     Private Sub objScan_TransferImage(ByVal sender As Object, ByVal args As TwainDotNet.TransferImageEventArgs)
         ' A transfer without an image is ignored, so the previous preview and ScannedImage remain.
+        ' The replaced preview is released, unless it is this same image or the one a confirmed
+        ' earlier showing of the dialog handed to the caller.
         If args.Image IsNot Nothing Then
+            Dim imgPrecedente As Image = picScan.Image
             picScan.Image = args.Image
             ScannedImage = args.Image
+            If imgPrecedente IsNot Nothing AndAlso imgPrecedente IsNot args.Image AndAlso Not bSeleziona Then imgPrecedente.Dispose()
         End If
     End Sub
 
